@@ -7,10 +7,10 @@ Public Class WD_DASK
 
     Public Delegate Sub CallbackDelegate()
 
-    Public Const ErrorNoCard As Short = -1
-    Public Const ErrorInvalidHandle As Short = -2
-    Public Const ErrorInvalidRange As Short = -3
-    Public Const ErrorInvalidBuffer As Short = -4
+    Private Const ErrorNoCard As Short = -1
+    Private Const ErrorInvalidHandle As Short = -2
+    Private Const ErrorInvalidRange As Short = -3
+    Private Const ErrorInvalidBuffer As Short = -4
 
     ' The scan and sample intervals count ticks of a 40 MHz timebase.
     Private Const TicksPerMillisecond As Long = 40000
