@@ -182,6 +182,12 @@ Public Class Form1
     Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Dim errno As Int16
 
+        ' Driver buffers are freed with the card's handle, so before the card is released.
+        If (alloc = 2) Then
+            WD_Buffer_Free(m_dev, data_buffer_0)
+            WD_Buffer_Free(m_dev, data_buffer_1)
+        End If
+
         If (m_dev >= 0) Then
             errno = WD_Release_Card(m_dev)
         End If
@@ -189,9 +195,6 @@ Public Class Form1
         If (alloc = 1) Then
             Marshal.FreeHGlobal(data_buffer_0)
             Marshal.FreeHGlobal(data_buffer_1)
-        ElseIf (alloc = 2) Then
-            WD_Buffer_Free(m_dev, data_buffer_0)
-            WD_Buffer_Free(m_dev, data_buffer_1)
         End If
 
         gh.Free()
@@ -257,6 +260,7 @@ Public Class Form1
 
         If (retval < 0) Then
             MessageBox.Show("WD_AI_ContVScale error!")
+            index = index + 1
             Return
         End If
 

@@ -125,9 +125,14 @@ Public Class WD_DASK
         Return Marshal.AllocHGlobal(CInt(BufferSize))
     End Function
 
+    ' A running acquisition that writes into the buffer ends before the buffer is freed.
     Public Shared Function WD_Buffer_Free(ByVal CardNumber As Short, ByVal Buffer As IntPtr) As Short
-        If Find(CardNumber) Is Nothing Then Return ErrorInvalidHandle
-        Marshal.FreeHGlobal(Buffer)
+        SyncLock Gate
+            Dim card As Card = Find(CardNumber)
+            If card Is Nothing Then Return ErrorInvalidHandle
+            If card.Run.Buffers IsNot Nothing AndAlso Array.IndexOf(card.Run.Buffers, Buffer) >= 0 Then card.Run.Done = True
+            Marshal.FreeHGlobal(Buffer)
+        End SyncLock
         Return 0
     End Function
 

@@ -218,7 +218,7 @@ Public Class Form1
             Return
         End If
 
-        ' The button stays disabled until UpdatePlot runs or the start fails, so only one
+        ' The button stays disabled until UpdatePlot runs or the start or CallBack fails, so only one
         ' acquisition is started at a time.
         button1.Enabled = False
 
@@ -239,6 +239,7 @@ Public Class Form1
         result = WD_DASK.WD_AI_AsyncClear(m_dev, start_pos, access_cnt)
         If result < 0 Then
             MessageBox.Show("WD_AI_ContVScale error!")
+            Invoke(New MakeDelegate(Sub() button1.Enabled = True))
             Return
         End If
 
@@ -246,6 +247,7 @@ Public Class Form1
         result = WD_DASK.WD_AI_ContVScale(m_dev, range, m_data_buffer, voltage_ptr, 1024)
         If (result < 0) Then
             MessageBox.Show("WD_AI_ContVScale error!")
+            Invoke(New MakeDelegate(Sub() button1.Enabled = True))
             Return
         Else
             UpdatePlot()
