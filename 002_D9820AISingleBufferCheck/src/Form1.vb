@@ -63,7 +63,7 @@ Public Class Form1
         Dim ret = 0
         Dim d As New Form2()
         d.ShowDialog()
-        cardT = CType(d.ComboBox1.SelectedIndex, Integer)
+        cardT = d.ComboBox1.SelectedIndex
         cardnum = d.ComboBox2.SelectedIndex
         bustype = d.ComboBox3.SelectedIndex
 
@@ -116,8 +116,7 @@ Public Class Form1
             MessageBox.Show("WD_AI_CH_Config error!")
         End If
 
-        ' 16 * 2048 / 16 evaluates to 2048.
-        m_data_buffer = WD_DASK.WD_Buffer_Alloc(m_dev, 16 * 2048 / 16)
+        m_data_buffer = WD_DASK.WD_Buffer_Alloc(m_dev, 2048)
 
         ' The array is pinned so WD_AI_ContVScale can write volts through voltage_ptr. It stays
         ' pinned until FormClosing frees the handle.
