@@ -139,7 +139,7 @@ Public Class Form1
     Private Sub button1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles button1.Click
         Dim ret As Short
         Dim ActualCount As UInteger
-        Dim IdxArray As UShort
+        Dim BufferId As UShort
 
         ret = WD_DASK.WD_AI_Config(m_dev, 3, 255, 0, 0, 255)
         If (ret < 0) Then
@@ -147,32 +147,32 @@ Public Class Form1
             Return
         End If
 
-        ' IdxArray receives the buffer id that WD_AI_ContReadChannel uses next.
-        ret = WD_DASK.WD_AI_ContBufferSetup(m_dev, m_data_buffer, 1024, IdxArray)
+        ' BufferId receives the id that WD_AI_ContReadChannel uses next.
+        ret = WD_DASK.WD_AI_ContBufferSetup(m_dev, m_data_buffer, 1024, BufferId)
         If (ret < 0) Then
             MessageBox.Show("WD_AI_ContBufferSetup error!")
             Return
         End If
 
-        ret = WD_DASK.WD_AI_ContReadChannel(m_dev, 0, IdxArray, 1024, 1, 1, 2)
+        ret = WD_DASK.WD_AI_ContReadChannel(m_dev, 0, BufferId, 1024, 1, 1, 2)
         If (ret < 0) Then
             MessageBox.Show("WD_AI_ContReadChannel error!")
             Return
         End If
 
-        Dim ActualCount2 As UInteger
-        Dim IdxArray2 As Byte
+        Dim StartPos As UInteger
+        Dim Stopped As Byte
 
-        ' This polls until IdxArray2 turns nonzero, on the UI thread.
+        ' This polls until Stopped turns nonzero, on the UI thread.
         Do
-            ret = WD_DASK.WD_AI_AsyncCheck(m_dev, IdxArray2, ActualCount)
+            ret = WD_DASK.WD_AI_AsyncCheck(m_dev, Stopped, ActualCount)
             If (ret < 0) Then
                 MessageBox.Show("WD_AI_AsyncCheck error!")
                 Return
             End If
-        Loop While (IdxArray2 = 0)
+        Loop While (Stopped = 0)
 
-        ret = WD_DASK.WD_AI_AsyncClear(m_dev, ActualCount2, ActualCount)
+        ret = WD_DASK.WD_AI_AsyncClear(m_dev, StartPos, ActualCount)
         If (ret < 0) Then
             MessageBox.Show("WD_AI_ContVScale error!")
             Return

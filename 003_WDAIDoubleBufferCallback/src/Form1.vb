@@ -203,7 +203,7 @@ Public Class Form1
 
     Private Sub button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles button1.Click
         Dim ret As Int16
-        Dim ch As UInt16
+        Dim BufferId As UInt16
 
         button1.Enabled = 0
         Button2.Enabled = 1
@@ -224,13 +224,13 @@ Public Class Form1
 
         ' Buffers are set up in the order buffer_0 then buffer_1, which fixes the order CallBack
         ' alternates in.
-        ret = WD_AI_ContBufferSetup(m_dev, data_buffer_0, 4000, ch)
+        ret = WD_AI_ContBufferSetup(m_dev, data_buffer_0, 4000, BufferId)
         If (ret < 0) Then
             MessageBox.Show("WD_AI_ContBufferSetup error!")
             Return
         End If
 
-        ret = WD_AI_ContBufferSetup(m_dev, data_buffer_1, 4000, ch)
+        ret = WD_AI_ContBufferSetup(m_dev, data_buffer_1, 4000, BufferId)
         If (ret < 0) Then
             MessageBox.Show("WD_AI_ContBufferSetup error!")
             Return
@@ -239,7 +239,7 @@ Public Class Form1
         index = 0
 
         ' The sample count equals the per-buffer size passed to WD_AI_ContBufferSetup.
-        ret = WD_AI_ContReadChannel(m_dev, 0, ch, 4000, 1000, 1000, 2)
+        ret = WD_AI_ContReadChannel(m_dev, 0, BufferId, 4000, 1000, 1000, 2)
 
         If (ret < 0) Then
             MessageBox.Show("WD_AI_ContReadChannel error!")
@@ -279,11 +279,11 @@ Public Class Form1
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Dim retval As Int16
-        Dim Access1, stopped As UInt32
+        Dim AccessCnt, StartPos As UInt32
 
         Button2.Enabled = 0
 
-        retval = WD_AI_AsyncClearEx(m_dev, stopped, Access1, 1)
+        retval = WD_AI_AsyncClearEx(m_dev, StartPos, AccessCnt, 1)
 
         button1.Enabled = 1
         ' Resetting index makes the next Start read buffer_0 first.

@@ -197,7 +197,7 @@ Public Class Form1
 
     Private Sub button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles button1.Click
         Dim result As Int16
-        Dim half_buffer As UInt16
+        Dim buffer_id As UInt16
 
         ''Set up event callback function
         result = WD_DASK.WD_AI_EventCallBack_x64(m_dev, 1, 0, m_del)
@@ -212,7 +212,7 @@ Public Class Form1
             Return
         End If
 
-        result = WD_DASK.WD_AI_ContBufferSetup(m_dev, m_data_buffer, 1024, half_buffer)
+        result = WD_DASK.WD_AI_ContBufferSetup(m_dev, m_data_buffer, 1024, buffer_id)
         If (result < 0) Then
             MessageBox.Show("WD_AI_ContBufferSetup error!")
             Return
@@ -222,7 +222,7 @@ Public Class Form1
         ' acquisition is started at a time.
         button1.Enabled = False
 
-        result = WD_DASK.WD_AI_ContReadChannel(m_dev, 0, half_buffer, 1024, 1, 1, 2)
+        result = WD_DASK.WD_AI_ContReadChannel(m_dev, 0, buffer_id, 1024, 1, 1, 2)
         If (result < 0) Then
             MessageBox.Show("WD_AI_ContReadChannel error!")
             button1.Enabled = True
