@@ -19,9 +19,9 @@ Public Class Form1
         Dim bmpShow As New Bitmap(PicScreen.Width, PicScreen.Height)
         Dim i As Long
         Dim ch As Long
-        Dim h As Long
+        Dim idx As Long
         Dim w As Long = PicScreen.Width
-        Dim h2 As Long = PicScreen.Height
+        Dim ht As Long = PicScreen.Height
         Dim lastx(3) As Long
         Dim lasty(3) As Long
         Dim x As Long
@@ -34,7 +34,7 @@ Public Class Form1
             g.FillRectangle(Brushes.Black, 0, 0, PicScreen.Width, PicScreen.Height)
             For i = 0 To acq_count - 1
                 ch = 0
-                h = i Mod acq_count
+                idx = i Mod acq_count
 
                 If (ch <> 0) Then
                     x = lastx(0)
@@ -45,9 +45,9 @@ Public Class Form1
                 End If
 
                 ' Zero volts sits at mid-height, and div volts span the full picture height. For
-                ' example, with h2 = 186, div = 10 and 2.5 V, y = 93 - 46.5, which rounds to about
+                ' example, with ht = 186, div = 10 and 2.5 V, y = 93 - 46.5, which rounds to about
                 ' 46.
-                y = h2 / 2 - voltage_array(h) * h2 / div
+                y = ht / 2 - voltage_array(idx) * ht / div
                 ' A lasty of -1 marks "no previous point", so the first sample draws no line.
                 If (lasty(ch) <> -1) Then
                     g.DrawLine(Pens.Yellow, lastx(ch), lasty(ch), x, y)

@@ -17,9 +17,9 @@ Public Class Form1
     Private m_del As WD_DASK.CallbackDelegate
 
     Private Sub ShowData(ByVal startidx As Long, ByVal acq_count As Long)
-        Dim i, j, k, l As Long
+        Dim i, ch, x, y As Long
         Dim wid, ht As Long
-        Dim xa(3), ya(3) As Long
+        Dim lastx(3), lasty(3) As Long
         Dim idx As Long
 
         ' The waveform is drawn off-screen and then assigned in one step.
@@ -28,8 +28,8 @@ Public Class Form1
         ht = PicScreen.Height
 
         For i = 0 To 3
-            xa(i) = -1
-            ya(i) = -1
+            lastx(i) = -1
+            lasty(i) = -1
         Next i
 
         Using grBack As Graphics = Graphics.FromImage(back_img)
@@ -38,29 +38,29 @@ Public Class Form1
             grBack.FillRectangle(Brushes.Black, 0, 0, PicScreen.Width, PicScreen.Height)
             For i = 0 To acq_count - 1
 
-                j = 0
+                ch = 0
 
                 idx = i Mod acq_count
 
-                If j <> 0 Then
-                    k = xa(0)
+                If ch <> 0 Then
+                    x = lastx(0)
                 Else
                     ' Spreads samples from x=0 to x=wid, so acq_count must be at least 2. With
                     ' wid=238 and acq_count=1024, sample 512 lands near x=119.
-                    k = (i * wid) / (acq_count - 1)
+                    x = (i * wid) / (acq_count - 1)
                 End If
 
                 ' Maps volts to pixels with 0 V at mid-height and a visible span of div volts.
                 ' With ht=193 and div=10, 2.5 V gives 96.5 - 48.25, about pixel row 48.
-                l = CLng(ht / 2 - voltage_array(idx) * ht / div)
+                y = CLng(ht / 2 - voltage_array(idx) * ht / div)
 
                 ' A value of -1 marks that there is no previous point yet, so the first sample
                 ' starts the trace without drawing a segment.
-                If ya(j) <> -1 Then
-                    grBack.DrawLine(Pens.Yellow, xa(j), ya(j), k, l)
+                If lasty(ch) <> -1 Then
+                    grBack.DrawLine(Pens.Yellow, lastx(ch), lasty(ch), x, y)
                 End If
-                xa(j) = k
-                ya(j) = l
+                lastx(ch) = x
+                lasty(ch) = y
 
             Next i
 
