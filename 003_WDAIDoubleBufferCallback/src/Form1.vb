@@ -91,8 +91,7 @@ Public Class Form1
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim Form2 As New Form2
-        Dim errno As Object
-        errno = 0
+        Dim errno As Int16
 
 
         Form2.ShowDialog()

@@ -106,7 +106,7 @@ Public Class Form1
     '****************************************************************************************
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim result As Object = 0
+        Dim result As Int16
         Dim inputform As New Form2()
 
         'Get Card Type
