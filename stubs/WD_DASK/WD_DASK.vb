@@ -89,8 +89,8 @@ Public Class WD_DASK
         Return Double.Parse(text, Globalization.CultureInfo.InvariantCulture)
     End Function
 
-    Public Shared Function WD_Register_Card(ByVal CardType As UShort, ByVal card_num As UShort) As Short
-        If card_num <> 0 Then Return ErrorNoCard
+    Public Shared Function WD_Register_Card(ByVal CardType As UShort, ByVal CardNum As UShort) As Short
+        If CardNum <> 0 Then Return ErrorNoCard
         SyncLock Gate
             Dim handle As Short = NextHandle
             Cards.Add(handle, New Card)
